@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="THDirSurgeryEntryPatientSelect.aspx.vb" Inherits="Theatre_THSurgeryPatientSelect" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="THDirSurgeryEntryPatientSelect.aspx.vb" Inherits="Theatre_THSurgeryPatientSelect" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">
@@ -18,6 +18,10 @@
        <link href="../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css" rel="stylesheet">
        <script type="text/javascript" src="../js/jquery-latest.pack.js"> </script>
    <script type="text/javascript">
+       function ShowError(title, message) {
+           $('#divErrorMessage').text(title + ': ' + message).show();
+       }
+
        $(function () {
 
            $('#txtSearchPatientID').on('input', function () {
@@ -216,7 +220,7 @@
                                      <asp:TemplateField>
                                         <ItemTemplate>
                                             <asp:Button ID="imgEdit" runat="server" ToolTip="Select" CssClass="NewButton"
-                                                CommandName="SelectItem" CommandArgument='<%#Container.RowIndex%>' Style="margin-top: 0px; margin-left: 5px; margin-right: 5px;" Text ="Add"  />
+                                                CommandName="SelectItem" CommandArgument='<%#CType(Container, GridViewRow).RowIndex%>' Style="margin-top: 0px; margin-left: 5px; margin-right: 5px;" Text ="Add"  />
                                             <input id="hidPtNo" runat="server" type="hidden" value='<%#Convert.ToString(DataBinder.Eval(Container, "DataItem.PtNo"),Globalization.CultureInfo.CurrentCulture)%>' />
                                         </ItemTemplate>
                                         <HeaderStyle Width="12px" />
@@ -326,7 +330,7 @@
                             <ItemTemplate>
                                 <tr>
                                     <td style="width: 5%">
-                                        <%#ItemIndex+1%>
+                                        <%#Container.ItemIndex+1%>
                                     </td>
                                     <td style="width: 5%;">
                                         <%#(New GenFunction).GetDateString(Container.DataItem("SRD_DATE"), "dd/MM/yyyy")%>

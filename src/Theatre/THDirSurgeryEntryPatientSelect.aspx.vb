@@ -254,7 +254,7 @@ Public Class Theatre_THSurgeryPatientSelect
         Dim sRegDate As DateTime = Nothing
         Dim dtpatient As DataTable = New PatientBLL().GetPatientById(ptno, "", "", "", "")
         If dtpatient.Rows.Count > 0 Then
-            sRegdatestr = GenFun.GetDateString(dtpatient(0)("PTD_DATE").ToString, "dd/MM/yyyy")
+            sRegdatestr = GenFun.GetDateString(dtpatient.Rows(0)("PTD_DATE").ToString, "dd/MM/yyyy")
             If Not GenFun.ConvertToDate(sRegdatestr, sRegDate, "dd/MM/yyyy") Then Return False
         End If
         If surgerydate < sRegDate Then
