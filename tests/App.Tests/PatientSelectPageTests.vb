@@ -77,7 +77,8 @@ Public Class PatientSelectPageTests
         Open()
         Search("txtSearchPatientID", " p002 ")
         Assert.Equal({"P002"}, Values("grdPatients_hidPtNo"))
-        For Each Shown As String In {"Omar Outpatient", ">M<", ">" & Math.Floor((Date.Today - #7/1/1975#).TotalDays / 365.25) & "<", "0501110002", "omar@example.com", "Omani"}
+        Dim Age As Integer = Date.Today.Year - 1975 - If(Date.Today < New Date(Date.Today.Year, 7, 1), 1, 0)
+        For Each Shown As String In {"Omar Outpatient", ">M<", ">" & Age & "<", "0501110002", "omar@example.com", "Omani"}
             Assert.Contains(Shown, Html)
         Next
     End Sub
