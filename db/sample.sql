@@ -1,6 +1,6 @@
 -- A few rows to try every job of the page on.
 INSERT INTO PATIENT VALUES
-    ('P001', 'Anna Admitted', 'F', '1980-03-15', '0501110001', 'anna@example.com', 'Irish', CURRENT_DATE - 400),
+    ('P001', 'Anna O''Neill', 'F', '1980-03-15', '0501110001', 'anna@example.com', 'Irish', CURRENT_DATE - 400),
     ('P002', 'Omar Outpatient', 'M', '1975-07-01', '0501110002', 'omar@example.com', 'Omani', CURRENT_DATE - 30),
     ('P003', 'Nina New', 'F', '1990-12-31', '0501110003', 'nina@example.com', 'Indian', CURRENT_DATE - 10),
     ('P004', 'Dan Discharged', 'M', '1960-01-20', '0501110004', 'dan@example.com', 'Danish', CURRENT_DATE - 90);

@@ -238,7 +238,7 @@ Public Class Theatre_THSurgeryPatientSelect
                     End If
 
                 End If
-                RunScript("SwitchtoRequestEntryPage('" & surgeryPt_No & "','" & sAdmitIPNo & "','" & sVisitSlno & "','" & SurgeryCode & "','" & TheatreCode & "','" & sIsReg & "','" & SNewVisit & "','" & Mode & "','" & ptname.Trim & "','" & GenFun.GetDateString(sdate, "dd/MM/yyyy") & "','" & PtSurgeoncode.Trim & "','" & PtSurgeondesc.Trim & "')", True)
+                RunScript("SwitchtoRequestEntryPage('" & HttpUtility.JavaScriptStringEncode(surgeryPt_No) & "','" & HttpUtility.JavaScriptStringEncode(sAdmitIPNo) & "','" & HttpUtility.JavaScriptStringEncode(sVisitSlno) & "','" & HttpUtility.JavaScriptStringEncode(SurgeryCode) & "','" & HttpUtility.JavaScriptStringEncode(TheatreCode) & "','" & HttpUtility.JavaScriptStringEncode(sIsReg) & "','" & SNewVisit & "','" & Mode & "','" & HttpUtility.JavaScriptStringEncode(ptname.Trim) & "','" & GenFun.GetDateString(sdate, "dd/MM/yyyy") & "','" & HttpUtility.JavaScriptStringEncode(PtSurgeoncode.Trim) & "','" & HttpUtility.JavaScriptStringEncode(PtSurgeondesc.Trim) & "')", True)
             End If
         Catch ex As Exception
             _GenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message _
@@ -376,7 +376,7 @@ Public Class Theatre_THSurgeryPatientSelect
 
     Public Function IsEmail(ByVal email As String) As Boolean
         ' compares email id agains the pattern and returns true or false
-        Static rg As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("^[_a-z0-9-]+(.[a-z0-9-]+)@[a-z0-9-]+(.[a-z0-9-]+)*(.[a-z]{2,4})$")
+        Static rg As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("^[_a-z0-9-]+(\.[a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,4})$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         Return rg.IsMatch(email)
     End Function
 
@@ -482,7 +482,7 @@ Public Class Theatre_THSurgeryPatientSelect
                 Dim Srentryid = e.CommandArgument
                 Dim sIsReg = CType(e.Item.FindControl("hidCancelled"), System.Web.UI.HtmlControls.HtmlInputHidden).Value.Trim
                 Dim Mode As String = "Edit"
-                RunScript("SwitchtoRequestEntryPage('" + sptno & "','" & sIPno & "','" & sVisitNo & "','" & SurgeryCode & "','" & TheatreCode & "','" & Srentryid & "','" & sIsReg & "','" & Mode & "','" & ptname.Trim & "')", True)
+                RunScript("SwitchtoRequestEntryPage('" + HttpUtility.JavaScriptStringEncode(sptno) & "','" & HttpUtility.JavaScriptStringEncode(sIPno) & "','" & HttpUtility.JavaScriptStringEncode(sVisitNo) & "','" & HttpUtility.JavaScriptStringEncode(SurgeryCode) & "','" & HttpUtility.JavaScriptStringEncode(TheatreCode) & "','" & HttpUtility.JavaScriptStringEncode(Srentryid) & "','" & HttpUtility.JavaScriptStringEncode(sIsReg) & "','" & Mode & "','" & HttpUtility.JavaScriptStringEncode(ptname.Trim) & "')", True)
             End If
         Catch ex As Exception
             _GenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message _

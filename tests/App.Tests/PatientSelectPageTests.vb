@@ -130,7 +130,7 @@ Public Class PatientSelectPageTests
         Open()
         Search("txtSearchPatientID", "P001")
         Add(Today)
-        Assert.Contains("SwitchtoRequestEntryPage('P001','IP001','','S01','T1','','N','New','Anna Admitted','" & Today & "','D01','Dr. Grey')", Html)
+        Assert.Contains("SwitchtoRequestEntryPage('P001','IP001','','S01','T1','','N','New','Anna O\u0027Neill','" & Today & "','D01','Dr. Grey')", Html)
     End Sub
 
     <Theory>
@@ -255,5 +255,7 @@ Public Class PatientSelectPageTests
         PostBack("__EVENTTARGET", "btnView")
         PostBack("RptSurgeryEntryList$ctl02$btnEdit.x", "5", "RptSurgeryEntryList$ctl02$btnEdit.y", "5")
         Assert.Contains("SwitchtoRequestEntryPage('P002','','V0001','S02','T2','2','N','Edit','Omar Outpatient')", Html)
+        PostBack("RptSurgeryEntryList$ctl03$btnEdit.x", "5", "RptSurgeryEntryList$ctl03$btnEdit.y", "5")
+        Assert.Contains("SwitchtoRequestEntryPage('P001','IP001','','S01','T1','1','N','Edit','Anna O\u0027Neill')", Html)
     End Sub
 End Class
