@@ -122,7 +122,7 @@ Public Class Theatre_THSurgeryPatientSelect
             If e.CommandName = "SelectItem" Then
                 Dim GenFun As New GenFunction
                 Dim sIsReg As String = ""
-                Dim sIPno, sVisitNo, SurgeryCode, TheatreCode, Mode, SNewVisit, ptname, PtSurgeondesc, PtSurgeoncode As String
+                Dim SurgeryCode, TheatreCode, Mode, SNewVisit, ptname, PtSurgeondesc, PtSurgeoncode As String
                 If CType(grdPatients.Rows(e.CommandArgument).FindControl("txtSurgery"), System.Web.UI.HtmlControls.HtmlInputText).Value.Trim.Length <= 0 Or CType(grdPatients.Rows(e.CommandArgument).FindControl("hidSurgCode"), System.Web.UI.HtmlControls.HtmlInputHidden).Value.Trim.Length <= 0 Then
                     GenFun.RunScript(Me, "ShowError('Warning','Surgery cannot be blank');", True)
                     CType(grdPatients.Rows(e.CommandArgument).FindControl("txtSurgery"), System.Web.UI.HtmlControls.HtmlInputText).Focus()
@@ -160,7 +160,6 @@ Public Class Theatre_THSurgeryPatientSelect
                 Dim sAdmitIPNo As String = ""
                 Dim sVisitSlno As String = ""
                 Dim surgeryPt_No As String = CType(grdPatients.Rows(e.CommandArgument).FindControl("hidPtNo"), System.Web.UI.HtmlControls.HtmlInputHidden).Value.Trim
-                Dim ConsolidateStatus As String = ""
                 Dim IsFromConsolidate As Integer = 0
                 Dim ssurgerydate As Date = Nothing
                 If Not IsNothing(Request("Type")) Then
@@ -176,7 +175,6 @@ Public Class Theatre_THSurgeryPatientSelect
                                 Exit Sub
                             End If
                         End If
-                        ConsolidateStatus = "Consolidate"
                         IsFromConsolidate = 1
                     End If
                 End If
@@ -221,7 +219,6 @@ Public Class Theatre_THSurgeryPatientSelect
                 SurgeryCode = CType(grdPatients.Rows(e.CommandArgument).FindControl("hidSurgCode"), System.Web.UI.HtmlControls.HtmlInputHidden).Value.Trim
                 TheatreCode = CType(grdPatients.Rows(e.CommandArgument).FindControl("hidTheatre"), System.Web.UI.HtmlControls.HtmlInputHidden).Value.Trim
                 Mode = "New"
-                sIPno = ""
                 SNewVisit = "N"
 
                 ptname = CType(grdPatients.Rows(e.CommandArgument).FindControl("hidPtName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value.Trim
