@@ -443,8 +443,6 @@ Public Class Theatre_THSurgeryPatientSelect
 
             dt = TheaterBL.GetSurgeryEntrySearchData(CriteriaCond)
 
-            If dt.Rows.Count <= 0 Then
-            End If
             RptSurgeryEntryList.DataSource = dt
             RptSurgeryEntryList.DataBind()
             txtDate.Focus()
